@@ -1,0 +1,564 @@
+using System;
+using System.Runtime.InteropServices;
+using System.Drawing;
+
+namespace ConverterDLL
+{
+	public class Converter:IDisposable
+	{
+		#region effects
+
+		public ConverterDLL.Converter.Effects _effects;
+
+		#endregion
+
+		#region constructor
+
+		public Converter(ref int Error)
+		{
+			_effects = new ConverterDLL.Converter.Effects();
+
+			// Error first takes the gflLibraryInit code. Only when that is 0 does gflLibraryInitEx
+			// run, and its result replaces it.
+			int nError = Module1.gflLibraryInit();
+			Error = nError;
+			if(nError == 0)
+				Error = Module1.gflLibraryInitEx(0, 0, 0, 0);
+
+			Module1.gflEnableLZW(1);
+			// DefaultSaveParams is static, so every new Converter resets the defaults shared by
+			// all instances.
+			DefaultSaveParams.Quality	=			65;
+			DefaultSaveParams.Progressive			=			false;
+			DefaultSaveParams.OptimizeHuffmanTable	=			false;
+			DefaultSaveParams.Compression			=			TIFFCompression.NO_COMPRESSION;
+			DefaultSaveParams.CompressionLevel		=			7;
+		}
+
+		#endregion
+		#region destructor
+
+		private void LibraryExit()
+		{
+			Module1.gflLibraryExit();
+		}
+		#endregion
+
+		#region public
+
+		#region common
+
+		unsafe public int NumberOfFormats()
+		{
+			return Module1.gflGetNumberOfFormat();
+		}
+
+		unsafe static public void SetPluginsPath(string path)
+		{
+			System.IntPtr sbHwnd;
+			sbHwnd = Marshal.StringToHGlobalAnsi(path);
+			sbyte * sb = (sbyte *)sbHwnd.ToPointer();
+			Module1.gflSetPluginsPathname(sb);
+		}
+
+		#endregion
+
+		#region file operation
+
+		#region save
+
+		public struct SAVE_PARAMS
+		{
+			#region constructor
+
+			#region flag
+
+			public ConverterDLL.Converter.Flags flag;
+
+			#endregion
+
+			#region FormatName
+
+			public string FormatName;
+
+			#endregion
+
+			#region Compression
+
+			public TIFFCompression Compression;
+
+			#endregion
+
+			#region Quality
+
+			public int Quality;
+
+			#endregion
+
+			#region CompressionLevel
+
+			public int CompressionLevel;
+
+			#endregion
+
+			#region Interlaced
+
+			public bool Interlaced;
+
+			#endregion
+
+			#region Progressive
+
+			public bool Progressive;
+
+			#endregion
+
+			#region OptimizeHuffmanTable
+
+			public bool OptimizeHuffmanTable;
+
+			#endregion
+
+			#region InAscii
+
+			public bool InAscii;
+
+			#endregion
+
+			#region Offset
+
+			public int Offset;
+
+			#endregion
+
+			#region ChannelOrder
+
+			public RAWChannelOrder ChannelOrder;
+
+			#endregion
+
+			#region ChannelType
+
+			public RAWChannelType ChannelType;
+
+			#endregion
+
+			#endregion
+
+		}
+
+		#region Enums
+
+
+		/// <summary>
+		/// These numbers are cast straight into the native Compression field, so they must not be
+		/// renumbered.
+		/// </summary>
+		public enum TIFFCompression
+		{
+			NO_COMPRESSION = 0,
+			RLE = 1,
+			LZW = 2,
+			CCITT_FAX3 = 7,
+			CCITT_FAX3_2D = 8,
+			CCITT_FAX4 = 9
+		}
+
+		public enum Dither
+		{
+			No_Dither,
+			Pattern_Dither,
+			Halftone45_Dither,
+			HalfTone90_Dither,
+			Adaptive,
+			Floyd_Steinberg
+		}
+
+		/// <summary>
+		/// These values are passed as int to gflChangeColorDepth and must keep their numbers.
+		/// </summary>
+		public enum ColorDepth
+		{
+			BINARY			= 1,
+			_4GREY			= 2,
+			_8GREY			= 3,
+			_16GREY			= 4,
+			_32GREY			= 5,
+			_64GREY			= 6,
+			_128GREY		= 7,
+			_216GREY		= 8,
+			_256GREY		= 9,
+
+			_8COLORS		= 12,
+			_16COLORS		= 13,
+			_32COLORS		= 14,
+			_64COLORS		= 15,
+			_216COLORS		= 17,
+			_256COLORS		= 18,
+			RGB				= 19,
+			RGBA			= 20,
+			BGR				= 21,
+			ABGR			= 22,
+			BGRA			= 23
+		}
+
+		/// <summary>
+		/// These bit values are stored in the native reserver1 field.
+		/// </summary>
+		public enum Flags
+		{
+			SAVE_REPLACE_EXTENSION	= 0x0001,
+			SAVE_ANYWAY				= 0x0004
+		}
+
+		public enum RAWChannelType
+		{
+			CTYPE_GREYSCALE,
+			CTYPE_RGB,
+			CTYPE_BGR,
+			CTYPE_RGBA,
+			CTYPE_ABGR,
+			CTYPE_CMY,
+			CTYPE_CMYK
+		}
+
+		public enum RAWChannelOrder
+		{
+			CORDER_INTERLEAVED,
+			CORDER_SEQUENTIAL,
+			CORDER_SEPARATE
+		}
+
+		#endregion
+
+		public static SAVE_PARAMS DefaultSaveParams = new SAVE_PARAMS();
+
+
+		unsafe private static void _SetSaveParams(GFL_SAVE_PARAMS* gfl_save_params, GFL_FILE_INFORMATION* info)
+		{
+			// The output format is taken from the source file's format index.
+			gfl_save_params->Format = info->FormatIndex;
+			gfl_save_params->Quality = (short)DefaultSaveParams.Quality;
+			gfl_save_params->Progressive = (byte)(DefaultSaveParams.Progressive ? 1 : 0);
+			gfl_save_params->OptimizeHuffmanTable = (byte)(DefaultSaveParams.OptimizeHuffmanTable ? 1 : 0);
+			gfl_save_params->Compression = (short)DefaultSaveParams.Compression;
+			gfl_save_params->CompressionLevel = (short)DefaultSaveParams.CompressionLevel;
+		}
+
+		unsafe private static void PrepareToSave(string src, GFL_BITMAP **src_bmp, GFL_SAVE_PARAMS *gfl_save_params, GFL_FILE_INFORMATION *info)
+		{
+			_SetSaveParams(gfl_save_params, info);
+			int seek;
+			// The extension is the text after the last dot, or empty when there is none. Only an
+			// exact lowercase "gif" takes the GIF path.
+			seek = src.LastIndexOf('.');
+			string ext;
+			if(seek >= 0)
+				ext = src.Substring(seek+1);
+			else
+				ext = "";
+			if(ext.CompareTo("gif") == 0)
+			{
+				// GIF holds at most 256 colours. The bitmap is reduced without dithering, and
+				// *src_bmp is replaced through the same pointer.
+				Module1.gflChangeColorDepth((*src_bmp), src_bmp, (int)ColorDepth._256COLORS, 0);
+				// reserver1 carries the Flags value (see _SetParameters), so 1 here matches
+				// SAVE_REPLACE_EXTENSION.
+				gfl_save_params->reserver1 = 1;
+				gfl_save_params->Interlaced = 1;
+			}
+		}
+
+		unsafe private static HBITMAP__ * getHBitmap(Image src)
+		{
+			System.IntPtr pHBitmap;
+			// The cast throws InvalidCastException for any Image that is not a Bitmap. The new GDI
+			// handle must be released with FreeHBitmap.
+			pHBitmap = ((Bitmap)src).GetHbitmap();
+			HBITMAP__ * hBitmap;
+			hBitmap = (HBITMAP__ *)pHBitmap.ToPointer();
+			return hBitmap;
+		}
+
+		unsafe private static void FreeHBitmap(HBITMAP__ **hBitmap)
+		{
+			Module1.DeleteObject((*hBitmap));
+		}
+
+		unsafe private static Image getImage(HBITMAP__ *src)
+		{
+			System.IntPtr hBitmap;
+			hBitmap = new IntPtr(src);
+			Image dest;
+			dest = Image.FromHbitmap(hBitmap);
+			return(dest);
+		}
+
+		unsafe private static int ChangeColorDepth(GFL_BITMAP *src_bmp, GFL_BITMAP **dest_bmp)
+		{
+			// Always targets RGB with adaptive dithering, unlike ChangeToRGB, which passes 0 (no
+			// dither).
+			return(Module1.gflChangeColorDepth(src_bmp, dest_bmp, (int)ColorDepth.RGB, (int)Dither.Adaptive));
+		}
+
+		unsafe private static int ChangeToRGB(GFL_BITMAP *src_bmp, GFL_BITMAP **dest_bmp)
+		{
+			int error = 0;
+			ushort ColorModel;
+			// The colour model is read from the first 16 bits of the native bitmap, so this relies
+			// on that field leading the struct. Only models 2 and 4 are converted. Any other model
+			// leaves *dest_bmp unset and still returns 0.
+			ColorModel = *((ushort *)src_bmp);
+			if (ColorModel == 4 || ColorModel == 2)
+			{
+				error = Module1.gflChangeColorDepth(src_bmp, dest_bmp, (int)ColorDepth.RGB, 0);
+			}
+			return error;
+		}
+
+		unsafe public string GetError(int error)
+		{
+			// The code is narrowed to short before lookup.
+			return new String(Module1.gflGetErrorString((short)error));
+		}
+
+		/// <summary>
+		/// This is the inverse of _SetParameters. Any nonzero native byte becomes true, and Offset
+		/// is not filled.
+		/// </summary>
+		unsafe private static void _InitConvertParams(ref SAVE_PARAMS save_params, GFL_SAVE_PARAMS *gfl_save_params)
+		{
+			save_params.flag = (ConverterDLL.Converter.Flags)gfl_save_params->reserver1;
+			save_params.FormatName =  new string(Module1.gflGetFormatNameByIndex(gfl_save_params->Format));
+			save_params.Compression = (TIFFCompression)gfl_save_params->Compression;
+			save_params.Quality = gfl_save_params->Quality;
+			save_params.CompressionLevel = gfl_save_params->CompressionLevel;
+			byte Interleaved;
+			if(gfl_save_params->Interlaced == 0)
+				Interleaved = 0;
+			else
+				Interleaved = 1;
+			save_params.Interlaced = (Interleaved != 0);
+			byte Progressive;
+			if(gfl_save_params->Progressive == 0)
+				Progressive = 0;
+			else
+				Progressive = 1;
+			save_params.Progressive = (Progressive != 0);
+			byte OptimizeHuffmanTable;
+			if(gfl_save_params->OptimizeHuffmanTable == 0)
+				OptimizeHuffmanTable = 0;
+			else
+				OptimizeHuffmanTable = 1;
+			save_params.OptimizeHuffmanTable = (OptimizeHuffmanTable != 0);
+			byte InAscii;
+			if(gfl_save_params->InAscii == 0)
+				InAscii = 0;
+			else
+				InAscii = 1;
+			save_params.InAscii = (InAscii != 0);
+			save_params.ChannelOrder = (RAWChannelOrder)gfl_save_params->ChannelOrder;
+			save_params.ChannelType = (RAWChannelType)gfl_save_params->ChannelType;
+		}
+
+		/// <summary>
+		/// Numeric fields are narrowed to short, so out-of-range values wrap. For example, a
+		/// Quality of 70000 arrives as 4464.
+		/// </summary>
+		unsafe private static void _SetParameters(SAVE_PARAMS save_params, GFL_SAVE_PARAMS *gfl_save_params)
+		{
+			gfl_save_params->reserver1 = (int)save_params.flag;
+			sbyte * FormatName;
+			System.IntPtr pFormatName;
+			pFormatName = Marshal.StringToHGlobalAnsi(save_params.FormatName);
+			FormatName = (sbyte *)pFormatName.ToPointer();
+			// The format name is resolved to an index by the native lookup, not kept as text.
+			gfl_save_params->Format = Module1.gflGetFormatIndexByName(FormatName);
+			gfl_save_params->Compression= (short)save_params.Compression;
+			gfl_save_params->Quality = (short)save_params.Quality;
+			gfl_save_params->CompressionLevel = (short)save_params.CompressionLevel;
+			gfl_save_params->Interlaced = (byte)(save_params.Interlaced ? 1 : 0);
+			gfl_save_params->Progressive = (byte)(save_params.Progressive ? 1 : 0);
+			gfl_save_params->OptimizeHuffmanTable = (byte)(save_params.OptimizeHuffmanTable ? 1 : 0);
+			gfl_save_params->InAscii = (byte)(save_params.InAscii ? 1 : 0);
+			gfl_save_params->ChannelOrder = (short)save_params.ChannelOrder;
+			gfl_save_params->ChannelType= (short)save_params.ChannelType;
+		}
+
+		public void Dispose()
+		{
+			Dispose(true);
+			GC.SuppressFinalize(this);
+		}
+
+		#endregion
+
+		#region effects
+
+		#region Effects classes
+
+		public class Effects
+		{
+			#region Enum
+
+			public enum EDGE_DETECT
+			{
+				LIGHT,
+				MEDIUM,
+				HEAVY
+			}
+
+			public enum FLIP_MODE
+			{
+				FLIP_HORIZONTAL,
+				FLIP_VERTICAL,
+				FLIP_BOTH
+			}
+
+			public enum RESIZE_MODE
+			{
+				RESIZE_QUICK=0,
+				RESIZE_BILINEAR=1,
+				RESIZE_HERMITE=2,
+				RESIZE_GAUSSIAN=3,
+				RESIZE_BELL=4,
+				RESIZE_BSPLINE=5,
+				RESIZE_MITCHELL=6,
+				RESIZE_LANCZOS=7
+			}
+
+			#endregion
+
+			#region constructor
+
+			/// <summary>
+			/// Each component is 0–255 and is widened to short.
+			/// </summary>
+			unsafe private void _SetColor(Color color, GFL_COLOR* gfl_color)
+			{
+				gfl_color->alpha = (short)color.A;
+				gfl_color->blue = (short)color.B;
+				gfl_color->green = (short)color.G;
+				gfl_color->red = (short)color.R;
+			}
+
+			#endregion
+
+		}
+
+		#endregion
+
+		#endregion
+
+		#region file informations
+
+		public struct FILE_INFO
+		{
+			#region constructor
+
+			#region Type
+
+			public ushort Type;
+			#endregion
+
+			#region Origin
+
+			public ushort Origin;
+			#endregion
+
+			#region Width
+
+			public int Width;
+			#endregion
+
+			#region Height
+
+			public int Height;
+			#endregion
+
+			#region FormatIndex
+
+			public int FormatIndex;
+			#endregion
+
+			#region FormatName
+
+			public string FormatName;
+			#endregion
+
+			#region Description
+
+			public string Description;
+			#endregion
+
+			#region Xdpi
+
+			public ushort Xdpi;
+			#endregion
+
+			#region Ydpi
+
+			public ushort Ydpi;
+			#endregion
+
+			#region BitsPerComponent
+
+			public ushort BitsPerComponent;
+			#endregion
+
+			#region ComponentsPerPixel
+
+			public ushort ComponentsPerPixel;
+			#endregion
+
+			#region NumberOfImages
+
+			public int NumberOfImages;
+			#endregion
+
+			#region FileSize
+
+			public uint FileSize;
+			#endregion
+
+			#region ColorModel
+
+			public ushort ColorModel;
+			#endregion
+
+			#region Compression
+
+			public ushort Compression;
+			#endregion
+
+			#region CompressionDescription
+
+			public string CompressionDescription;
+			#endregion
+
+			#endregion
+		}
+
+		#endregion
+
+		#endregion
+
+		#endregion
+
+		#region protected
+
+		/// <summary>
+		/// The library is shut down only on an explicit Dispose, when disposing is true.
+		/// </summary>
+		protected virtual void Dispose(bool disposing)
+		{
+			// Free Unmanaged Memory, other objects maintained by the CLR don't need to be Disposed
+			if(disposing)
+			{
+				Module1.gflLibraryExit();
+			}
+		}
+
+		#endregion
+	}
+}
