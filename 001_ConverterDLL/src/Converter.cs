@@ -444,6 +444,32 @@ namespace ConverterDLL
 
 			#endregion
 
+			#region Resize
+
+			/// <summary>
+			/// On success dest becomes a new image of width x height. On an error dest is left as
+			/// it was and the native error code is returned.
+			/// </summary>
+			unsafe public int Resize(Image src, ref Image dest, int width, int height, RESIZE_MODE mode)
+			{
+				HBITMAP__ * hBitmap = getHBitmap(src);
+				GFL_BITMAP * src_bmp;
+				GFL_BITMAP * dest_bmp;
+				Module1.gflConvertDDBIntoBitmap(hBitmap, &src_bmp);
+				FreeHBitmap(&hBitmap);
+				int error = Module1.gflResize(src_bmp, &dest_bmp, width, height, (int)mode, 0);
+				Module1.gflFreeBitmap(src_bmp);
+				if(error != 0)
+					return error;
+				Module1.gflConvertBitmapIntoDDB(dest_bmp, &hBitmap);
+				Module1.gflFreeBitmap(dest_bmp);
+				dest = getImage(hBitmap);
+				FreeHBitmap(&hBitmap);
+				return error;
+			}
+
+			#endregion
+
 		}
 
 		#endregion

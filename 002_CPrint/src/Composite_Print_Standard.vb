@@ -1991,7 +1991,7 @@ Public Class Composite_Print_Standard
 #Region "Function to set resize mode"
 
     Private m_ResizeMode As ConverterDLL.Converter.Effects.RESIZE_MODE = _
-        ConverterDLL.Converter.Effects.RESIZE_MODE.MEDIUM
+        ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_MITCHELL
 
     Public Property ResizeMode As ConverterDLL.Converter.Effects.RESIZE_MODE
         Get
@@ -2002,21 +2002,21 @@ Public Class Composite_Print_Standard
             ' matching item is already checked.
             m_ResizeMode = Mode
             Select Case m_ResizeMode
-                Case ConverterDLL.Converter.Effects.RESIZE_MODE.LOW
+                Case ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_QUICK
                     mnuResizeMode_DropDownItemClicked(Nothing, New ToolStripItemClickedEventArgs(QuickToolStripMenuItem))
-                Case ConverterDLL.Converter.Effects.RESIZE_MODE.MEDIUM
+                Case ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_MITCHELL
                     mnuResizeMode_DropDownItemClicked(Nothing, New ToolStripItemClickedEventArgs(MitchellToolStripMenuItem))
-                Case ConverterDLL.Converter.Effects.RESIZE_MODE.HIGH
+                Case ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_LANCZOS
                     mnuResizeMode_DropDownItemClicked(Nothing, New ToolStripItemClickedEventArgs(LanczosToolStripMenuItem))
-                Case ConverterDLL.Converter.Effects.RESIZE_MODE.BILINEAR_FAST
+                Case ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_BILINEAR
                     mnuResizeMode_DropDownItemClicked(Nothing, New ToolStripItemClickedEventArgs(BilinearToolStripMenuItem))
-                Case ConverterDLL.Converter.Effects.RESIZE_MODE.BICUBIC_BELL
+                Case ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_BELL
                     mnuResizeMode_DropDownItemClicked(Nothing, New ToolStripItemClickedEventArgs(BellToolStripMenuItem))
-                Case ConverterDLL.Converter.Effects.RESIZE_MODE.BICUBIC_BSPLINE
+                Case ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_BSPLINE
                     mnuResizeMode_DropDownItemClicked(Nothing, New ToolStripItemClickedEventArgs(BSplineToolStripMenuItem))
-                Case ConverterDLL.Converter.Effects.RESIZE_MODE.BICUBIC_GAUSSIAN
+                Case ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_GAUSSIAN
                     mnuResizeMode_DropDownItemClicked(Nothing, New ToolStripItemClickedEventArgs(GaussianToolStripMenuItem))
-                Case ConverterDLL.Converter.Effects.RESIZE_MODE.BICUBIC_HERMITE
+                Case ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_HERMITE
                     mnuResizeMode_DropDownItemClicked(Nothing, New ToolStripItemClickedEventArgs(HermiteToolStripMenuItem))
             End Select
         End Set
@@ -2047,21 +2047,21 @@ Public Class Composite_Print_Standard
 
         Select Case selText
             Case "Gaussian"
-                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.BICUBIC_GAUSSIAN
+                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_GAUSSIAN
             Case "Bell"
-                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.BICUBIC_BELL
+                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_BELL
             Case "B-Spline"
-                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.BICUBIC_BSPLINE
+                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_BSPLINE
             Case "Lanczos"
-                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.HIGH
+                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_LANCZOS
             Case "Mitchell"
-                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.MEDIUM
+                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_MITCHELL
             Case "Hermite"
-                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.BICUBIC_HERMITE
+                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_HERMITE
             Case "Bilinear"
-                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.BILINEAR_FAST
+                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_BILINEAR
             Case "Quick"
-                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.LOW
+                m_ResizeMode = ConverterDLL.Converter.Effects.RESIZE_MODE.RESIZE_QUICK
         End Select
 
         tlbViewMode.HideDropDown()

@@ -73,6 +73,26 @@ Friend Module General
         Public SimpleLayout As SimpleLayoutBlock
         Private _isSimpleLayout As Boolean
 
+        ''' <summary>
+        ''' Expects one layout line: page size, name and blocks separated by ";". A composite
+        ''' layout, such as "8x11;name;4 2 4 5 0 0;2 2 3 2 0 10", has one or more LayoutBlock
+        ''' values. A simple layout, such as "s;name;4 6", has one SimpleLayoutBlock value.
+        ''' </summary>
+        Public Sub New(ByVal Line As String)
+            Dim vals() As String = Line.Split(";"c)
+            PageSize = vals(0)
+            Name = vals(1)
+            _isSimpleLayout = IsLayoutSimple(PageSize)
+            If _isSimpleLayout Then
+                SimpleLayout = New SimpleLayoutBlock(vals(2))
+            Else
+                LayoutSet = New List(Of LayoutBlock)
+                For I As Integer = 2 To vals.Length - 1
+                    LayoutSet.Add(New LayoutBlock(vals(I)))
+                Next
+            End If
+        End Sub
+
         Public ReadOnly Property IsSimpleLayout() As Boolean
             Get
                 Return _isSimpleLayout
