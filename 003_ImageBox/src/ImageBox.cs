@@ -299,6 +299,8 @@ namespace ImageBox
 					imgW=imgH=0;
 					imgX=imgY= 0;
 					imgZoom = imgZoomX = imgZoomY = 1f;
+					ClearSelection();
+					UpdateScrolls();
 				}
 				else
 				{
@@ -737,7 +739,7 @@ namespace ImageBox
 						Drag=true;
 					else
 					{
-						SizeMode=SizeModeEnum.Free;
+						sizeMode=SizeModeEnum.Free;
 						// ZoomOut, or a right click in Zoom, halves the zoom straight away,
 						// centred on the clicked point. No drag is started.
 						SetCenteredZoom(imgZoom/2f, DragX1, DragY1);

@@ -166,13 +166,14 @@ namespace ImageLib
 
         /// <summary>
         /// Calls can be nested: AutoWhiteBalance runs AutoContrast inside itself. Only the
-        /// outermost call resets the counters and sets OpsTotal, so the inner operation adds to the
-        /// outer estimate instead of restarting it.
+        /// outermost call names the operation, resets the counters and sets OpsTotal, so the inner
+        /// operation keeps the outer name and adds to the outer estimate instead of restarting it.
         /// </summary>
         private void ProgressBegin(BitmapEx.OperationTypeEnum operationType)
         {
             if (Progressing == 0)
             {
+                OpName = operationType.ToString();
                 LastProgress = 0;
                 OpsDone = 0;
 
