@@ -403,7 +403,10 @@ Public Class Composite_Print_Standard
             Return
         End If
 
+        ' The previous images get their own orientation back before they are let go.
+        If ImgList IsNot Nothing Then DeRotate()
         ImgList = _imglist
+        Rotated.Clear()
 
         For I As Integer = 0 To ImgList.Count - 1
             ' Rotated is indexed in step with ImgList.
@@ -435,7 +438,9 @@ Public Class Composite_Print_Standard
             Return
         End If
 
+        If ImgList IsNot Nothing Then DeRotate()
         ImgList = _imglist
+        Rotated.Clear()
         ' Labels can only be shown after this overload has run, because the other Init leaves
         ' lblList unset.
         lblList = _lbllist
@@ -700,13 +705,19 @@ Public Class Composite_Print_Standard
 
         SelectedLayout = index
 
+        GeneratePages(index)
+
+        PlacePanels()
+
+    End Sub
+
+    Private Sub GeneratePages(ByVal index As Integer)
+
         If LayoutType = LayoutTypeEnum.Simple OrElse LayoutType = LayoutTypeEnum.FullPage Then
             GenerateSimplePanels(index)
         Else
             GeneratePanels(index)
         End If
-
-        PlacePanels()
 
     End Sub
 
@@ -783,6 +794,10 @@ Public Class Composite_Print_Standard
             End If
 
         Next
+
+        ' Every page holds as many images as the first, which GenerateCurrentPage uses to group
+        ' images for printing.
+        layOnPage = imgPageNr.LastIndexOf(0) + 1
 
         If AutoRotateMode Then AutoRotate()
 
@@ -887,12 +902,9 @@ Public Class Composite_Print_Standard
                 x6.Intersect(imgBounds(I))
             End If
 
-            ' A page is closed when the next image carries a higher page number. layOnPage becomes
-            ' the number of images on the closed page, which GenerateCurrentPage later uses to
-            ' group images for printing.
+            ' A page is closed when the next image carries a higher page number.
             If I < imgBounds.Count - 1 AndAlso imgPageNr(I + 1) > imgPageNr(I) Then
 
-                layOnPage = cnt + 1
                 cnt = 0
 
                 imgPages.Add(bm)
@@ -1270,7 +1282,7 @@ Public Class Composite_Print_Standard
 
     Private Sub drawImages(ByVal Index As Integer, ByVal Graph As Graphics)
 
-        If Index >= imgPages.Count Then Exit Sub
+        If Index < 0 OrElse Index >= imgPages.Count Then Exit Sub
 
         Graph.Clear(Color.White)
         Graph.DrawImage(imgPages.Item(Index), 0, 0)
@@ -1325,7 +1337,7 @@ Public Class Composite_Print_Standard
             cfVal = "0" & cfVal
         Next
 
-        path = startP & "\" & name & cfVal & "." & compl
+        path = System.IO.Path.Combine(startP, name & cfVal & "." & compl)
 
         Return path
 
@@ -1336,8 +1348,9 @@ Public Class Composite_Print_Standard
         If dlgPrintToFile.ShowDialog() = Windows.Forms.DialogResult.OK Then
 
             ' Setting output params
+            Dim screenZoom As Double = ZoomFactor
             ZoomFactor = dlgPrintToFile.nudDPI.Value / 50
-            GeneratePanels(SelectedLayout)
+            GeneratePages(SelectedLayout)
 
             Dim fNameType As String = dlgPrintToFile.cmbFileType.SelectedItem.ToString()
             Dim tiffComp As Integer = dlgPrintToFile.cmbTiffCompression.SelectedIndex
@@ -1408,7 +1421,8 @@ Public Class Composite_Print_Standard
 
             End Select
 
-            ' This rebuilds the screen pages after export.
+            ' This rebuilds the screen pages after export, at the zoom they had.
+            ZoomFactor = screenZoom
             SelectLayout(SelectedLayout)
 
         End If

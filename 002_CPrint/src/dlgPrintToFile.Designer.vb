@@ -165,7 +165,7 @@ Partial Class dlgPrintToFile
         'cmbFileType
         '
         Me.cmbFileType.FormattingEnabled = True
-        Me.cmbFileType.Items.AddRange(New Object() {"Jpeg", "Tiff", "Gif ", "Png", "Bmp"})
+        Me.cmbFileType.Items.AddRange(New Object() {"Jpeg", "Tiff", "Gif", "Png", "Bmp"})
         Me.cmbFileType.Location = New System.Drawing.Point(105, 108)
         Me.cmbFileType.Name = "cmbFileType"
         Me.cmbFileType.Size = New System.Drawing.Size(120, 21)
@@ -208,6 +208,7 @@ Partial Class dlgPrintToFile
         'cmbTiffCompression
         '
         Me.cmbTiffCompression.FormattingEnabled = True
+        Me.cmbTiffCompression.Items.AddRange(New Object() {"None", "RLE", "LZW"})
         Me.cmbTiffCompression.Location = New System.Drawing.Point(88, 3)
         Me.cmbTiffCompression.Name = "cmbTiffCompression"
         Me.cmbTiffCompression.Size = New System.Drawing.Size(120, 21)
