@@ -260,8 +260,10 @@ namespace ConverterDLL
 			if(ext.CompareTo("gif") == 0)
 			{
 				// GIF holds at most 256 colours. The bitmap is reduced without dithering, and
-				// *src_bmp is replaced through the same pointer.
-				Module1.gflChangeColorDepth((*src_bmp), src_bmp, (int)ColorDepth._256COLORS, 0);
+				// *src_bmp is replaced through the same pointer; the original is then freed.
+				GFL_BITMAP * original_bmp = *src_bmp;
+				if(Module1.gflChangeColorDepth(original_bmp, src_bmp, (int)ColorDepth._256COLORS, 0) == 0)
+					Module1.gflFreeBitmap(original_bmp);
 				// reserver1 carries the Flags value (see _SetParameters), so 1 here matches
 				// SAVE_REPLACE_EXTENSION.
 				gfl_save_params->reserver1 = 1;
@@ -374,6 +376,7 @@ namespace ConverterDLL
 			FormatName = (sbyte *)pFormatName.ToPointer();
 			// The format name is resolved to an index by the native lookup, not kept as text.
 			gfl_save_params->Format = Module1.gflGetFormatIndexByName(FormatName);
+			Marshal.FreeHGlobal(pFormatName);
 			gfl_save_params->Compression= (short)save_params.Compression;
 			gfl_save_params->Quality = (short)save_params.Quality;
 			gfl_save_params->CompressionLevel = (short)save_params.CompressionLevel;
