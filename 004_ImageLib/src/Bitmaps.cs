@@ -230,8 +230,8 @@ namespace ImageLib
             int i = 0;
             while (count < (percentage * h.pixelsCount) / 100d)
             {
-                count += h.ColorOccurrence[i];
                 i++;
+                count += h.ColorOccurrence[i];
             }
             int minLevel = i;
 
@@ -239,9 +239,9 @@ namespace ImageLib
             i = h.ColorOccurrence.Length - 1;
             while (count < (percentage * h.pixelsCount) / 100d)
             {
+                i--;
                 count += h.ColorOccurrence[i];
                 outputLut[i] = h.ColorOccurrence.Length - 1;
-                i--;
             }
             int maxLevel = i;
 
@@ -478,7 +478,7 @@ namespace ImageLib
                 byte s, l;
                 data[i].ToHSL(out h, out s, out l);
                 //Convert back, remapping color S and L bytes through clipped histograms in the process.
-                data[i].FromHSL(h / 512.0, (double)tS[s] / 256.0, (double)tL[l] / 256.0);
+                data[i].FromHSL(h / 510.0, (double)tS[s] / 255.0, (double)tL[l] / 255.0);
 
                 OpsDone += kOpsToHSL + kOpsFromHSL;
                 if (OpsDone - LastProgress > kProgressStep)
