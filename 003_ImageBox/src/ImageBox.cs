@@ -72,6 +72,11 @@ namespace ImageBox
 				{
 					components.Dispose();
 				}
+				if (bmpImage!=null)
+					bmpImage.Dispose();
+				if (bmpDarken!=null)
+					bmpDarken.Dispose();
+				curPanOff.Dispose(); curPanOn.Dispose(); curZoom.Dispose(); curZoomIn.Dispose(); curZoomOut.Dispose();
 			}
 			base.Dispose( disposing );
 		}
@@ -310,6 +315,7 @@ namespace ImageBox
 					Graphics g;
 					g = Graphics.FromImage(bmpImage);
 					g.DrawImage(value, 0,0,value.Width,value.Height);
+					g.Dispose();
 
 					imgW=bmpImage.Width;
 					imgH=bmpImage.Height;
@@ -403,7 +409,8 @@ namespace ImageBox
 		{
 			if (!Registered)
 				return null;
-			if (bmpImage==null)
+			// No selection, or one under a pixel, has no image.
+			if (bmpImage==null || (int)selRect.Width<1 || (int)selRect.Height<1)
 				return null;
 
 			Bitmap bmpTemp;
@@ -418,8 +425,10 @@ namespace ImageBox
 				System.Drawing.Drawing2D.GraphicsPath gp= new System.Drawing.Drawing2D.GraphicsPath();
 				gp.AddEllipse(0,0,bmpTemp.Width,bmpTemp.Height);
 				g.SetClip(gp);
+				gp.Dispose();
 			}
 			g.DrawImage(bmpImage,0,0,selRect,GraphicsUnit.Pixel);
+			g.Dispose();
 			return bmpTemp;
 		}
 
@@ -573,6 +582,7 @@ namespace ImageBox
 								pen.DashPattern= new float[]{7,5,7,5};
 								if (selectionRect.Width>0 && selectionRect.Height>0)
 									gr.DrawEllipse(pen,selectionRect);									
+								pen.Dispose();
 							}
 							else
 							{
@@ -602,6 +612,7 @@ namespace ImageBox
 								// this method draws on gr afterwards is clipped to the ellipse
 								// too.
 								gr.SetClip(gp);
+								gp.Dispose();
 							}
 							if (selectionRect.Width>0 && selectionRect.Height>0 && selRect.Width>0 && selRect.Height>0)
 								gr.DrawImage(bmpImage, selectionRect, selRect, GraphicsUnit.Pixel);
@@ -720,7 +731,9 @@ namespace ImageBox
 					if (bmpImage!=null)
 					{
 						// The shaded copy is rebuilt on every select press so it matches the
-						// current image.
+						// current image. The previous copy is released first.
+						if (bmpDarken!=null)
+							bmpDarken.Dispose();
 						bmpDarken=(Bitmap) bmpImage.Clone();
 						Brightness(bmpDarken, -50);
 					}

@@ -201,6 +201,11 @@ public class ImageBoxTests : IDisposable
 		Assert.Equal(new RectangleF(0, 0, 800, 40), box.CurrentSelection);
 		box.ClearSelection();
 		Assert.True(box.CurrentSelection.IsEmpty);
+
+		// Each press rebuilds the shaded copy and releases the one before.
+		Bitmap shaded = (Bitmap)typeof(Box).GetField("bmpDarken", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(box);
+		Drag(10, 10, 20, 20);
+		Assert.Throws<ArgumentException>(() => shaded.Width);
 	}
 
 	[Fact]
@@ -231,6 +236,9 @@ public class ImageBoxTests : IDisposable
 		part = (Bitmap)box.GetSelectedImage(Color.Magenta);
 		SamePixel(Color.Magenta, part.GetPixel(0, 0));
 		SamePixel(src.GetPixel(25, 40), part.GetPixel(15, 20));
+
+		box.CurrentSelection = new RectangleF(10, 20, 0.5f, 40);
+		Assert.Null(box.GetSelectedImage());
 	}
 
 	[Fact]
