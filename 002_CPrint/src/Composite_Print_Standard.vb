@@ -285,6 +285,7 @@ Public Class Composite_Print_Standard
 
             End If
         Loop
+        sr.Close()
 
     End Sub
 
@@ -407,6 +408,8 @@ Public Class Composite_Print_Standard
         If ImgList IsNot Nothing Then DeRotate()
         ImgList = _imglist
         Rotated.Clear()
+        ' This overload has no labels, so none are drawn until the other overload runs again.
+        lblLoaded = False
 
         For I As Integer = 0 To ImgList.Count - 1
             ' Rotated is indexed in step with ImgList.
@@ -442,7 +445,7 @@ Public Class Composite_Print_Standard
         ImgList = _imglist
         Rotated.Clear()
         ' Labels can only be shown after this overload has run, because the other Init leaves
-        ' lblList unset.
+        ' lblList unset and lblLoaded False.
         lblList = _lbllist
 
         lblLoaded = True
@@ -496,15 +499,16 @@ Public Class Composite_Print_Standard
     Private Sub GenerateRectangle(ByVal data As LayoutBlock)
 
         Dim perLine As Integer = data.ImagesPerLine
-        ' "/" divides in floating point, and the Integer assignment uses banker's rounding: 6/2 =
-        ' 3, 5/2 = 2.5 gives 2, and 7/2 = 3.5 gives 4.
-        Dim perColumn As Integer = data.ImageNumber / data.ImagesPerLine
+        ' The rows are rounded up, 5 images at 2 per line give 3 rows, and the last row holds
+        ' only the images that are left.
+        Dim perColumn As Integer = (data.ImageNumber - 1) \ data.ImagesPerLine + 1
 
         For y As Integer = 0 To perColumn - 1
 
             For x As Integer = 0 To perLine - 1
 
                 Dim num As Integer = y * perLine + x
+                If num >= data.ImageNumber Then Exit For
 
                 ' Every cell is offset by 0.1 inch. Each row advances by the cell height plus PadY
                 ' plus lblHeight, which leaves room for the label.
@@ -727,7 +731,9 @@ Public Class Composite_Print_Standard
         imgBounds = New List(Of RectangleF)
         imgPageNr = New List(Of Integer)
         lblBounds = New List(Of RectangleF)
+        If imgPages IsNot Nothing Then imgPages.ForEach(Sub(pg) pg.Dispose())
         imgPages = New List(Of Image)
+        If pnlPages IsNot Nothing Then pnlPages.ForEach(Sub(pn) pn.Dispose())
         pnlPages = New List(Of Panel)
         pnlShadows = New List(Of Panel)
 
@@ -893,8 +899,10 @@ Public Class Composite_Print_Standard
             End If
 
             ' Draw the label
-            If lblView Then
-                gr.DrawString(lblList(I), GenLblFont(CInt(DPIY)), Brushes.Black, lblBounds(I))
+            If lblView AndAlso lblLoaded Then
+                Using lblFont As Font = GenLblFont(CInt(DPIY))
+                    gr.DrawString(lblList(I), lblFont, Brushes.Black, lblBounds(I))
+                End Using
             End If
 
             If I < imgBounds.Count - 1 Then
@@ -907,6 +915,7 @@ Public Class Composite_Print_Standard
 
                 cnt = 0
 
+                gr.Dispose()
                 imgPages.Add(bm)
                 bm = New Bitmap(CInt(DPIX * PageW), CInt(DPIY * PageH), Drawing.Imaging.PixelFormat.Format24bppRgb)
                 gr = Graphics.FromImage(bm)
@@ -921,7 +930,8 @@ Public Class Composite_Print_Standard
 
         ' In this loop the last image never closes a page, so the final page always has at least
         ' one image and is added here.
-        If cnt <> 0 Then imgPages.Add(bm)
+        gr.Dispose()
+        If cnt <> 0 Then imgPages.Add(bm) Else bm.Dispose()
 
         ProgWin.Close()
 
@@ -932,6 +942,7 @@ Public Class Composite_Print_Standard
         layBounds = New List(Of RectangleF)
         imgBounds = New List(Of RectangleF)
         lblBounds = New List(Of RectangleF)
+        If imgPages IsNot Nothing Then imgPages.ForEach(Sub(pg) pg.Dispose())
         imgPages = New List(Of Image)
 
         ' Put rotated images back to normal
@@ -1008,8 +1019,10 @@ Public Class Composite_Print_Standard
         For I As Integer = 0 To ImgList.Count - 1
 
             ' Draw the label
-            If lblView Then
-                gr.DrawString(lblList(I), GenLblFont(CInt(DPIY)), Brushes.Black, lblBounds(I))
+            If lblView AndAlso lblLoaded Then
+                Using lblFont As Font = GenLblFont(CInt(DPIY))
+                    gr.DrawString(lblList(I), lblFont, Brushes.Black, lblBounds(I))
+                End Using
             End If
 
             If CropToFitMode Then
@@ -1055,6 +1068,7 @@ Public Class Composite_Print_Standard
             ' pages hold 3, 3 and 1.
             If cnt = layBounds.Count - 1 Then
                 cnt = 0
+                gr.Dispose()
                 imgPages.Add(bm)
                 bm = New Bitmap(CInt(DPIX * PageW), CInt(DPIY * PageH), Drawing.Imaging.PixelFormat.Format24bppRgb)
                 gr = Graphics.FromImage(bm)
@@ -1069,7 +1083,8 @@ Public Class Composite_Print_Standard
 
         ' If the last image filled its page exactly, that page was already added and the fresh
         ' empty bitmap is dropped here.
-        If cnt <> 0 Then imgPages.Add(bm)
+        gr.Dispose()
+        If cnt <> 0 Then imgPages.Add(bm) Else bm.Dispose()
 
         ProgWin.Close()
 
@@ -1081,6 +1096,7 @@ Public Class Composite_Print_Standard
 
     Private Sub PlacePanels()
 
+        If pnlPages IsNot Nothing Then pnlPages.ForEach(Sub(pn) pn.Dispose())
         pnlPages = New List(Of Panel)
         pnlShadows = New List(Of Panel)
 
@@ -1545,8 +1561,10 @@ Public Class Composite_Print_Standard
                 If I <= ImgList.Count - 1 Then
 
                     ' Draw the text 
-                    If lblView Then
-                        gr.DrawString(lblList(I), GenLblFont(CInt(DPIY)), Brushes.Black, lblBounds(I))
+                    If lblView AndAlso lblLoaded Then
+                        Using lblFont As Font = GenLblFont(CInt(DPIY))
+                            gr.DrawString(lblList(I), lblFont, Brushes.Black, lblBounds(I))
+                        End Using
                     End If
 
                     If CropToFitMode Then
@@ -1595,8 +1613,10 @@ Public Class Composite_Print_Standard
                 If I < ImgList.Count Then
 
                     ' Draw the text 
-                    If lblView Then
-                        gr.DrawString(lblList(I), GenLblFont(CInt(DPIY)), Brushes.Black, lblBounds(I))
+                    If lblView AndAlso lblLoaded Then
+                        Using lblFont As Font = GenLblFont(CInt(DPIY))
+                            gr.DrawString(lblList(I), lblFont, Brushes.Black, lblBounds(I))
+                        End Using
                     End If
 
                     If CropToFitMode Then
@@ -1693,7 +1713,7 @@ Public Class Composite_Print_Standard
         DrawImage(e.Graphics, prnCurrentPage, r1, r2)
         ' The number of printed pages is taken from imgPages, the on-screen pages. imgPages must
         ' therefore come from the same layout that GeneratePrintPages has just rebuilt.
-        If CurrentPage = imgPages.Count - 1 Then
+        If CurrentPage >= imgPages.Count - 1 Then
             e.HasMorePages = False
         Else
             e.HasMorePages = True
@@ -1993,7 +2013,10 @@ Public Class Composite_Print_Standard
                       New Rectangle(CInt(srcRect.X), CInt(srcRect.Y), imgCopy.Width, imgCopy.Height), _
                       GraphicsUnit.Pixel)
 
+        gr2.Dispose()
+        Dim cropped As Image = imgCopy
         imgCopy = ResizeImage(imgCopy, dstRect.Width, dstRect.Height, m_ResizeMode)
+        cropped.Dispose()
         gr.DrawImage(imgCopy, dstRect.X, dstRect.Y, imgCopy.Width, imgCopy.Height)
         imgCopy.Dispose()
         GC.Collect()

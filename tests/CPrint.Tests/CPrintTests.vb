@@ -155,6 +155,13 @@ Public Class CPrintTests
         Assert.Equal(3, Pages().Count)
         Click(cp.tlbLayout, "2.5x3.5 Images")
         Assert.Equal(1, Pages().Count)
+        ' A block has one cell for each of its images, also when its last row is not full.
+        Dim cells As New List(Of RectangleF)
+        GetType(Composite_Print_Standard).GetField("layBounds", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(cp, cells)
+        Invoke("GenerateRectangle", New LayoutBlock("5 2 1 1 0 0"))
+        Assert.Equal(5, cells.Count)
+        Invoke("GenerateRectangle", New LayoutBlock("7 2 1 1 0 0"))
+        Assert.Equal(12, cells.Count)
     End Sub
 
     ' P3
@@ -244,6 +251,10 @@ Public Class CPrintTests
         Assert.True(Ink(labelBand) > small)
         cp.ViewLabels = False
         Assert.Equal(0, Ink(labelBand))
+        ' Images given without labels show none, whatever labels an earlier Init had.
+        cp.ViewLabels = True
+        cp.Init(Photos(1, 400, 500))
+        Assert.Equal(0, Ink(labelBand))
     End Sub
 
     ''' <summary>The number of pixels in r on the first page that are not white.</summary>
@@ -319,10 +330,22 @@ Public Class CPrintTests
     Public Sub PrintToPrinterPrintsEveryPage()
         cp.Init(Photos(5, 300, 200))
         Dim printed As Integer = 0
-        AddHandler cp.docPrint.PrintPage, Sub(s, e) printed += 1
+        AddHandler cp.docPrint.PrintPage,
+            Sub(s, e)
+                printed += 1
+                ' Ends a run that would never stop by itself.
+                If printed = 10 Then e.HasMorePages = False
+            End Sub
         AcceptNextDialog()
         cp.tlbPrintToPrinter.PerformClick()
         Assert.Equal(2, printed)
+        ' With no images one blank page is printed.
+        cp.Clear()
+        cp.docPrint.PrintController = New PreviewPrintController
+        printed = 0
+        AcceptNextDialog()
+        cp.tlbPrintToPrinter.PerformClick()
+        Assert.Equal(1, printed)
     End Sub
 
     <Fact>
