@@ -8,7 +8,7 @@ namespace ConverterDLL
 	{
 		#region effects
 
-		public ConverterDLL.Converter.Effects _effects;
+		public Effects _effects;
 
 		#endregion
 
@@ -16,16 +16,15 @@ namespace ConverterDLL
 
 		public Converter(ref int Error)
 		{
-			_effects = new ConverterDLL.Converter.Effects();
+			_effects = new Effects();
 
 			// Error first takes the gflLibraryInit code. Only when that is 0 does gflLibraryInitEx
 			// run, and its result replaces it.
-			int nError = Module1.gflLibraryInit();
-			Error = nError;
-			if(nError == 0)
-				Error = Module1.gflLibraryInitEx(0, 0, 0, 0);
+			Error = Gfl.gflLibraryInit();
+			if(Error == 0)
+				Error = Gfl.gflLibraryInitEx(0, 0, 0, 0);
 
-			Module1.gflEnableLZW(1);
+			Gfl.gflEnableLZW(1);
 			// DefaultSaveParams is static, so every new Converter resets the defaults shared by
 			// all instances.
 			DefaultSaveParams.Quality	=			65;
@@ -40,7 +39,7 @@ namespace ConverterDLL
 
 		private void LibraryExit()
 		{
-			Module1.gflLibraryExit();
+			Gfl.gflLibraryExit();
 		}
 		#endregion
 
@@ -50,15 +49,13 @@ namespace ConverterDLL
 
 		unsafe public int NumberOfFormats()
 		{
-			return Module1.gflGetNumberOfFormat();
+			return Gfl.gflGetNumberOfFormat();
 		}
 
 		unsafe static public void SetPluginsPath(string path)
 		{
-			System.IntPtr sbHwnd;
-			sbHwnd = Marshal.StringToHGlobalAnsi(path);
-			sbyte * sb = (sbyte *)sbHwnd.ToPointer();
-			Module1.gflSetPluginsPathname(sb);
+			System.IntPtr pPath = Marshal.StringToHGlobalAnsi(path);
+			Gfl.gflSetPluginsPathname((sbyte *)pPath.ToPointer());
 		}
 
 		#endregion
@@ -73,7 +70,7 @@ namespace ConverterDLL
 
 			#region flag
 
-			public ConverterDLL.Converter.Flags flag;
+			public Flags flag;
 
 			#endregion
 
@@ -262,58 +259,49 @@ namespace ConverterDLL
 				// GIF holds at most 256 colours. The bitmap is reduced without dithering, and
 				// *src_bmp is replaced through the same pointer; the original is then freed.
 				GFL_BITMAP * original_bmp = *src_bmp;
-				if(Module1.gflChangeColorDepth(original_bmp, src_bmp, (int)ColorDepth._256COLORS, 0) == 0)
-					Module1.gflFreeBitmap(original_bmp);
-				// reserver1 carries the Flags value (see _SetParameters), so 1 here matches
-				// SAVE_REPLACE_EXTENSION.
-				gfl_save_params->reserver1 = 1;
+				if(Gfl.gflChangeColorDepth(original_bmp, src_bmp, (int)ColorDepth._256COLORS, 0) == 0)
+					Gfl.gflFreeBitmap(original_bmp);
+				// reserver1 carries the Flags value (see _SetParameters).
+				gfl_save_params->reserver1 = (int)Flags.SAVE_REPLACE_EXTENSION;
 				gfl_save_params->Interlaced = 1;
 			}
 		}
 
 		unsafe private static HBITMAP__ * getHBitmap(Image src)
 		{
-			System.IntPtr pHBitmap;
 			// The cast throws InvalidCastException for any Image that is not a Bitmap. The new GDI
 			// handle must be released with FreeHBitmap.
-			pHBitmap = ((Bitmap)src).GetHbitmap();
-			HBITMAP__ * hBitmap;
-			hBitmap = (HBITMAP__ *)pHBitmap.ToPointer();
-			return hBitmap;
+			System.IntPtr pHBitmap = ((Bitmap)src).GetHbitmap();
+			return (HBITMAP__ *)pHBitmap.ToPointer();
 		}
 
 		unsafe private static void FreeHBitmap(HBITMAP__ **hBitmap)
 		{
-			Module1.DeleteObject((*hBitmap));
+			Gfl.DeleteObject((*hBitmap));
 		}
 
 		unsafe private static Image getImage(HBITMAP__ *src)
 		{
-			System.IntPtr hBitmap;
-			hBitmap = new IntPtr(src);
-			Image dest;
-			dest = Image.FromHbitmap(hBitmap);
-			return(dest);
+			return Image.FromHbitmap(new IntPtr(src));
 		}
 
 		unsafe private static int ChangeColorDepth(GFL_BITMAP *src_bmp, GFL_BITMAP **dest_bmp)
 		{
 			// Always targets RGB with adaptive dithering, unlike ChangeToRGB, which passes 0 (no
 			// dither).
-			return(Module1.gflChangeColorDepth(src_bmp, dest_bmp, (int)ColorDepth.RGB, (int)Dither.Adaptive));
+			return(Gfl.gflChangeColorDepth(src_bmp, dest_bmp, (int)ColorDepth.RGB, (int)Dither.Adaptive));
 		}
 
 		unsafe private static int ChangeToRGB(GFL_BITMAP *src_bmp, GFL_BITMAP **dest_bmp)
 		{
 			int error = 0;
-			ushort ColorModel;
 			// The colour model is read from the first 16 bits of the native bitmap, so this relies
 			// on that field leading the struct. Only models 2 and 4 are converted. Any other model
 			// leaves *dest_bmp unset and still returns 0.
-			ColorModel = *((ushort *)src_bmp);
+			ushort ColorModel = *((ushort *)src_bmp);
 			if (ColorModel == 4 || ColorModel == 2)
 			{
-				error = Module1.gflChangeColorDepth(src_bmp, dest_bmp, (int)ColorDepth.RGB, 0);
+				error = Gfl.gflChangeColorDepth(src_bmp, dest_bmp, (int)ColorDepth.RGB, 0);
 			}
 			return error;
 		}
@@ -321,7 +309,7 @@ namespace ConverterDLL
 		unsafe public string GetError(int error)
 		{
 			// The code is narrowed to short before lookup.
-			return new String(Module1.gflGetErrorString((short)error));
+			return new String(Gfl.gflGetErrorString((short)error));
 		}
 
 		/// <summary>
@@ -330,35 +318,15 @@ namespace ConverterDLL
 		/// </summary>
 		unsafe private static void _InitConvertParams(ref SAVE_PARAMS save_params, GFL_SAVE_PARAMS *gfl_save_params)
 		{
-			save_params.flag = (ConverterDLL.Converter.Flags)gfl_save_params->reserver1;
-			save_params.FormatName =  new string(Module1.gflGetFormatNameByIndex(gfl_save_params->Format));
+			save_params.flag = (Flags)gfl_save_params->reserver1;
+			save_params.FormatName =  new string(Gfl.gflGetFormatNameByIndex(gfl_save_params->Format));
 			save_params.Compression = (TIFFCompression)gfl_save_params->Compression;
 			save_params.Quality = gfl_save_params->Quality;
 			save_params.CompressionLevel = gfl_save_params->CompressionLevel;
-			byte Interleaved;
-			if(gfl_save_params->Interlaced == 0)
-				Interleaved = 0;
-			else
-				Interleaved = 1;
-			save_params.Interlaced = (Interleaved != 0);
-			byte Progressive;
-			if(gfl_save_params->Progressive == 0)
-				Progressive = 0;
-			else
-				Progressive = 1;
-			save_params.Progressive = (Progressive != 0);
-			byte OptimizeHuffmanTable;
-			if(gfl_save_params->OptimizeHuffmanTable == 0)
-				OptimizeHuffmanTable = 0;
-			else
-				OptimizeHuffmanTable = 1;
-			save_params.OptimizeHuffmanTable = (OptimizeHuffmanTable != 0);
-			byte InAscii;
-			if(gfl_save_params->InAscii == 0)
-				InAscii = 0;
-			else
-				InAscii = 1;
-			save_params.InAscii = (InAscii != 0);
+			save_params.Interlaced = gfl_save_params->Interlaced != 0;
+			save_params.Progressive = gfl_save_params->Progressive != 0;
+			save_params.OptimizeHuffmanTable = gfl_save_params->OptimizeHuffmanTable != 0;
+			save_params.InAscii = gfl_save_params->InAscii != 0;
 			save_params.ChannelOrder = (RAWChannelOrder)gfl_save_params->ChannelOrder;
 			save_params.ChannelType = (RAWChannelType)gfl_save_params->ChannelType;
 		}
@@ -370,12 +338,9 @@ namespace ConverterDLL
 		unsafe private static void _SetParameters(SAVE_PARAMS save_params, GFL_SAVE_PARAMS *gfl_save_params)
 		{
 			gfl_save_params->reserver1 = (int)save_params.flag;
-			sbyte * FormatName;
-			System.IntPtr pFormatName;
-			pFormatName = Marshal.StringToHGlobalAnsi(save_params.FormatName);
-			FormatName = (sbyte *)pFormatName.ToPointer();
+			System.IntPtr pFormatName = Marshal.StringToHGlobalAnsi(save_params.FormatName);
 			// The format name is resolved to an index by the native lookup, not kept as text.
-			gfl_save_params->Format = Module1.gflGetFormatIndexByName(FormatName);
+			gfl_save_params->Format = Gfl.gflGetFormatIndexByName((sbyte *)pFormatName.ToPointer());
 			Marshal.FreeHGlobal(pFormatName);
 			gfl_save_params->Compression= (short)save_params.Compression;
 			gfl_save_params->Quality = (short)save_params.Quality;
@@ -439,10 +404,10 @@ namespace ConverterDLL
 			/// </summary>
 			unsafe private void _SetColor(Color color, GFL_COLOR* gfl_color)
 			{
-				gfl_color->alpha = (short)color.A;
-				gfl_color->blue = (short)color.B;
-				gfl_color->green = (short)color.G;
-				gfl_color->red = (short)color.R;
+				gfl_color->alpha = color.A;
+				gfl_color->blue = color.B;
+				gfl_color->green = color.G;
+				gfl_color->red = color.R;
 			}
 
 			#endregion
@@ -458,14 +423,14 @@ namespace ConverterDLL
 				HBITMAP__ * hBitmap = getHBitmap(src);
 				GFL_BITMAP * src_bmp;
 				GFL_BITMAP * dest_bmp;
-				Module1.gflConvertDDBIntoBitmap(hBitmap, &src_bmp);
+				Gfl.gflConvertDDBIntoBitmap(hBitmap, &src_bmp);
 				FreeHBitmap(&hBitmap);
-				int error = Module1.gflResize(src_bmp, &dest_bmp, width, height, (int)mode, 0);
-				Module1.gflFreeBitmap(src_bmp);
+				int error = Gfl.gflResize(src_bmp, &dest_bmp, width, height, (int)mode, 0);
+				Gfl.gflFreeBitmap(src_bmp);
 				if(error != 0)
 					return error;
-				Module1.gflConvertBitmapIntoDDB(dest_bmp, &hBitmap);
-				Module1.gflFreeBitmap(dest_bmp);
+				Gfl.gflConvertBitmapIntoDDB(dest_bmp, &hBitmap);
+				Gfl.gflFreeBitmap(dest_bmp);
 				dest = getImage(hBitmap);
 				FreeHBitmap(&hBitmap);
 				return error;
@@ -584,7 +549,7 @@ namespace ConverterDLL
 			// Free Unmanaged Memory, other objects maintained by the CLR don't need to be Disposed
 			if(disposing)
 			{
-				Module1.gflLibraryExit();
+				Gfl.gflLibraryExit();
 			}
 		}
 

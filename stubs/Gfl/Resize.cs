@@ -4,7 +4,7 @@
 using System;
 using System.Collections.Generic;
 
-public static unsafe partial class Module1
+public static unsafe partial class Gfl
 {
 	/// <summary>The filters in the order of the resize methods, each with its support radius.</summary>
 	static readonly Func<double, double>[] filters =

@@ -62,7 +62,7 @@ public class ConverterTests
 	public void SetPluginsPathHandsThePathToTheLibrary()
 	{
 		Converter.SetPluginsPath("/opt/gfl/plugins");
-		FieldInfo path = typeof(Module1).GetField("pluginsPath", BindingFlags.NonPublic | BindingFlags.Static);
+		FieldInfo path = typeof(Gfl).GetField("pluginsPath", BindingFlags.NonPublic | BindingFlags.Static);
 		Assert.Equal("/opt/gfl/plugins", path.GetValue(null));
 	}
 

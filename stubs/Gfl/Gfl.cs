@@ -6,7 +6,7 @@ using System.Drawing;
 using System.Drawing.Imaging;
 using System.Runtime.InteropServices;
 
-public static unsafe partial class Module1
+public static unsafe partial class Gfl
 {
 	public const ushort GFL_GREY = 2, GFL_COLORS = 4, GFL_RGB = 16, GFL_BGRA = 256;
 	public const short GFL_NO_ERROR = 0, GFL_ERROR_BAD_BITMAP = 7, GFL_ERROR_BAD_PARAMETERS = 50;
