@@ -161,7 +161,7 @@ namespace ImageLib
         {
             LastProgress = OpsDone;
             if (Progress != null)
-                Progress(OpName, Math.Min(100f, (float)OpsDone / (float)OpsTotal * 100f));
+                Progress(OpName, Math.Min(100f, (float)OpsDone / OpsTotal * 100f));
         }
 
         /// <summary>
@@ -169,7 +169,7 @@ namespace ImageLib
         /// outermost call names the operation, resets the counters and sets OpsTotal, so the inner
         /// operation keeps the outer name and adds to the outer estimate instead of restarting it.
         /// </summary>
-        private void ProgressBegin(BitmapEx.OperationTypeEnum operationType)
+        private void ProgressBegin(OperationTypeEnum operationType)
         {
             if (Progressing == 0)
             {
@@ -359,24 +359,21 @@ namespace ImageLib
             //or the result will be unpredictable.
             originalBitmap = source;
 
-            int width = source.Width;
-            int height = source.Height;
-
             data = new ColorEx[source.Width * source.Height];
 
             // Locking as Format24bppRgb makes GDI+ hand over 3-byte pixels whatever the source
             // format is. Rows are addressed through Stride because each row can be padded beyond
             // width * 3 bytes.
-            System.Drawing.Imaging.BitmapData bd = source.LockBits(new Rectangle(0, 0, source.Width, source.Height), ImageLockMode.ReadOnly, PixelFormat.Format24bppRgb);
+            BitmapData bd = source.LockBits(new Rectangle(0, 0, source.Width, source.Height), ImageLockMode.ReadOnly, PixelFormat.Format24bppRgb);
             int bytesPerPixel = 3;
             for (int y = 0; y < bd.Height; y++)
             {
                 for (int x = 0; x < bd.Width; x++)
                 {
                     // In 24bpp memory, each pixel is stored as blue, green, red in that order.
-                    this.data[y * bd.Width + x].B = Marshal.ReadByte(bd.Scan0, bd.Stride * y + bytesPerPixel * x); ;
-                    this.data[y * bd.Width + x].G = Marshal.ReadByte(bd.Scan0, bd.Stride * y + bytesPerPixel * x + 1); ;
-                    this.data[y * bd.Width + x].R = Marshal.ReadByte(bd.Scan0, bd.Stride * y + bytesPerPixel * x + 2); ;
+                    this.data[y * bd.Width + x].B = Marshal.ReadByte(bd.Scan0, bd.Stride * y + bytesPerPixel * x);
+                    this.data[y * bd.Width + x].G = Marshal.ReadByte(bd.Scan0, bd.Stride * y + bytesPerPixel * x + 1);
+                    this.data[y * bd.Width + x].R = Marshal.ReadByte(bd.Scan0, bd.Stride * y + bytesPerPixel * x + 2);
                 }
             }
 
@@ -390,9 +387,6 @@ namespace ImageLib
         public Bitmap ToBitmap()
         {
             Bitmap result = new Bitmap(originalBitmap.Width, originalBitmap.Height, PixelFormat.Format24bppRgb);
-
-            int width = result.Width;
-            int height = result.Height;
 
             BitmapData bd = result.LockBits(new Rectangle(0, 0, result.Width, result.Height), ImageLockMode.WriteOnly, PixelFormat.Format24bppRgb);
             int bytesPerPixel = 3;
@@ -478,7 +472,7 @@ namespace ImageLib
                 byte s, l;
                 data[i].ToHSL(out h, out s, out l);
                 //Convert back, remapping color S and L bytes through clipped histograms in the process.
-                data[i].FromHSL(h / 510.0, (double)tS[s] / 255.0, (double)tL[l] / 255.0);
+                data[i].FromHSL(h / 510.0, tS[s] / 255.0, tL[l] / 255.0);
 
                 OpsDone += kOpsToHSL + kOpsFromHSL;
                 if (OpsDone - LastProgress > kProgressStep)
@@ -512,8 +506,8 @@ namespace ImageLib
 
             // This is the mean of a and b over all pixels. The loop above must finish before the
             // second pass, because every pixel's correction uses these means.
-            avgA /= (double)data.Length;
-            avgB /= (double)data.Length;
+            avgA /= data.Length;
+            avgB /= data.Length;
 
             //Adjust colors to desaturate the colors according to average hue in the picture.
             for (int i = 0; i < data.Length; i++)
@@ -523,8 +517,8 @@ namespace ImageLib
                 // The average cast is subtracted in proportion to lightness, so dark pixels shift
                 // less than bright ones. The 1.1 factor pushes slightly past the average. For
                 // example, avgA = 4 and L = 50 give a_corrn = -4 * 0.5 * 1.1 = -2.2.
-                double a_corrn = -(double)avgA * ((double)L / 100.0) * 1.1;
-                double b_corrn = -(double)avgB * ((double)L / 100.0) * 1.1;
+                double a_corrn = -avgA * (L / 100.0) * 1.1;
+                double b_corrn = -avgB * (L / 100.0) * 1.1;
 
                 data[i].FromLab(L, a + a_corrn, b + b_corrn); //100
 
@@ -596,9 +590,9 @@ namespace ImageLib
             double varMaxRb;
             double delMax;
 
-            Rt = ((double)R) / 255d;
-            Gt = ((double)G) / 255d;
-            Bt = ((double)B) / 255d;
+            Rt = R / 255d;
+            Gt = G / 255d;
+            Bt = B / 255d;
 
             varMin = Math.Min(Rt, Math.Min(Gt, Bt));
             varMax = Math.Max(Rt, Math.Max(Gt, Bt));
@@ -704,9 +698,9 @@ namespace ImageLib
         {
             double RF, GF, BF;
 
-            RF = ((double)R) / 255d;
-            GF = ((double)G) / 255d;
-            BF = ((double)B) / 255d;
+            RF = R / 255d;
+            GF = G / 255d;
+            BF = B / 255d;
 
             // Undoes the sRGB gamma curve. Values below the threshold sit on the linear segment.
             if (RF > 0.04045)
