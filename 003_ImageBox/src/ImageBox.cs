@@ -684,7 +684,7 @@ namespace ImageBox
 				{
 					for(int x=0; x < nWidth; ++x )
 					{
-						nVal = (int) (p[0] + nBrightness);
+						nVal = p[0] + nBrightness;
 
 						if (nVal < 0) 
 							nVal = 0;
@@ -878,8 +878,8 @@ namespace ImageBox
 						// Otherwise the dragged rectangle is fitted to the view with the smaller
 						// scale. Example: a 200x100 image-unit selection in a 600x400 view gives
 						// min(3, 4) = 3.
-						float pW= ((float) ScrW)/ selTemp.Width;
-						float pH= ((float) ScrH)/ selTemp.Height;
+						float pW= ScrW/ selTemp.Width;
+						float pH= ScrH/ selTemp.Height;
 						float val = Math.Min(pW, pH);
 						SetPosZoom(val, selTemp.X, selTemp.Y);
 					}
@@ -1067,13 +1067,13 @@ namespace ImageBox
 		{
 			// This converts the bar position back to an image-space offset, so it must stay the
 			// inverse of UpdateScrollsValues.
-			imgX = (float) -HScroll.Value/imgZoomX;
+			imgX = -HScroll.Value/imgZoomX;
 			this.Invalidate();
 		}
 
 		private void VScroll_Scroll(object sender, System.Windows.Forms.ScrollEventArgs e)
 		{
-			imgY = (float) -VScroll.Value/imgZoomY;
+			imgY = -VScroll.Value/imgZoomY;
 			this.Invalidate();
 		}
 
