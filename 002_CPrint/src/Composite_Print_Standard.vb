@@ -234,9 +234,9 @@ Public Class Composite_Print_Standard
         Dim h As Integer
         ' Keys must have the form "WxH" with both parts convertible to Integer. Any other key
         ' except "s" throws here.
-        Dim dim_ As String() = key.Split("x"c)
-        w = dim_(0)
-        h = dim_(1)
+        Dim sides As String() = key.Split("x"c)
+        w = sides(0)
+        h = sides(1)
 
         ' A key matches when both sides are within 1 inch of the page, so an 8.5x11 page matches
         ' "8x11".
@@ -255,14 +255,14 @@ Public Class Composite_Print_Standard
     Private Sub LoadLayout()
 
         ' Get all layout from file
-        Dim aName As Reflection.Assembly
+        Dim thisAssembly As Reflection.Assembly
         Dim aStream As Stream
         Dim sr As StreamReader
 
-        aName = System.Reflection.Assembly.GetExecutingAssembly()
+        thisAssembly = System.Reflection.Assembly.GetExecutingAssembly()
         ' Each line of this embedded resource is one layout. If the resource is absent, aStream is
         ' Nothing and the StreamReader constructor throws.
-        aStream = aName.GetManifestResourceStream("CPrint" + ".layout.txt")
+        aStream = thisAssembly.GetManifestResourceStream("CPrint.layout.txt")
         sr = New StreamReader(aStream)
 
         Do While Not sr.EndOfStream
@@ -903,11 +903,6 @@ Public Class Composite_Print_Standard
                 Using lblFont As Font = GenLblFont(CInt(DPIY))
                     gr.DrawString(lblList(I), lblFont, Brushes.Black, lblBounds(I))
                 End Using
-            End If
-
-            If I < imgBounds.Count - 1 Then
-                Dim x6 As RectangleF = imgBounds(I + 1)
-                x6.Intersect(imgBounds(I))
             End If
 
             ' A page is closed when the next image carries a higher page number.

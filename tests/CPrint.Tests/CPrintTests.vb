@@ -124,7 +124,6 @@ Public Class CPrintTests
         cp.tlbPrintToFile.PerformClick()
     End Sub
 
-    ' P1
     <Fact>
     Public Sub InitShowsTheLaidOutPagesAndClearRemovesThem()
         cp.Init(Photos(5, 300, 200))
@@ -137,7 +136,6 @@ Public Class CPrintTests
         Assert.Equal(0, cp.pnlMain.Controls.Count)
     End Sub
 
-    ' P2
     <Fact>
     Public Sub LayoutMenuOffersTheLayoutsForThePage()
         Dim texts As New List(Of String)
@@ -164,7 +162,6 @@ Public Class CPrintTests
         Assert.Equal(12, cells.Count)
     End Sub
 
-    ' P3
     <Fact>
     Public Sub ZoomRendersThePagesAtItsScale()
         cp.Init(Photos(2, 300, 200))
@@ -176,7 +173,6 @@ Public Class CPrintTests
         Assert.Equal(207, Pages()(0).Width)
     End Sub
 
-    ' P4
     <Fact>
     Public Sub UnitsChangeTheLayoutMenuTexts()
         cp.tlbCM.PerformClick()
@@ -186,7 +182,6 @@ Public Class CPrintTests
         Assert.Equal("(4)4x5", cp.tlbLayout.DropDownItems(0).Text)
     End Sub
 
-    ' P5
     <Fact>
     Public Sub ResizeModeChoosesTheResamplingMethod()
         Dim pattern As New Bitmap(60, 40, PixelFormat.Format32bppArgb)
@@ -205,7 +200,6 @@ Public Class CPrintTests
         Assert.NotEqual(quick, CType(Pages()(0), Bitmap).GetPixel(60, 60))
     End Sub
 
-    ' P6
     <Fact>
     Public Sub BestFitLeavesRoomAndCropFitFillsTheCell()
         UseBestFitWithoutRotation()
@@ -221,7 +215,6 @@ Public Class CPrintTests
         Assert.True(IsWhite(page.GetPixel(210, 200)))
     End Sub
 
-    ' P7
     <Fact>
     Public Sub AutoRotateTurnsImagesToFitTheirCells()
         Dim images As List(Of Image) = Photos(2, 300, 200)
@@ -236,7 +229,6 @@ Public Class CPrintTests
         Assert.Equal(300, images(1).Width)
     End Sub
 
-    ' P8
     <Fact>
     Public Sub ViewLabelsDrawsTheLabelsInTheChosenFont()
         UseBestFitWithoutRotation()
@@ -269,7 +261,6 @@ Public Class CPrintTests
         Return count
     End Function
 
-    ' P9
     <Fact>
     Public Sub PrintToFileWritesEachPageAtTheChosenDpiIntoTheFolder()
         cp.Init(Photos(5, 300, 200))
@@ -325,7 +316,6 @@ Public Class CPrintTests
         Assert.Equal(Path.Combine(folder, "name12.Bmp"), Invoke("GeneratePath", 11, folder, "name"))
     End Sub
 
-    ' P10
     <Fact>
     Public Sub PrintToPrinterPrintsEveryPage()
         cp.Init(Photos(5, 300, 200))
@@ -366,7 +356,6 @@ Public Class CPrintTests
         Assert.False(IsWhite(page.GetPixel(page.Width * 3 \ 4, page.Height \ 10)))
     End Sub
 
-    ' P11
     <Fact>
     Public Sub PageSettingsReloadTheLayoutsForThePaper()
         cp.Init(Photos(2, 300, 200))
@@ -378,7 +367,6 @@ Public Class CPrintTests
         Assert.True(Pages()(0).Width > Pages()(0).Height)
     End Sub
 
-    ' P12
     <Fact>
     Public Sub ProgressWindowShowsOnlyWhenAskedFor()
         Assert.False(ProgressWindowSeen())
@@ -402,7 +390,6 @@ Public Class CPrintTests
         Return seen
     End Function
 
-    ' P13
     <Fact>
     Public Sub PrinterSettingsAreHandedToThePrintDocument()
         Dim settings As New PrinterSettings With {.Copies = 2}
@@ -412,7 +399,6 @@ Public Class CPrintTests
         Assert.Same(settings, cp.PrinterSettings)
     End Sub
 
-    ' P14
     <Fact>
     Public Sub WithoutRegistrationInitShowsNothing()
         Dim other As New Composite_Print_Standard With {.Dock = DockStyle.Fill}
